@@ -90,7 +90,7 @@ Public Class Form1
 
                     Label1.Text = "Update Will Begin in "
                     Dim timeLeft As String = ""
-                    timeLeft = Math.Abs(DateDiff(DateInterval.Minute, CDate(Month(Now) & "/" & Day(Now) & "/" & Year(Now) & " " & timeToStart), Now))
+                    timeLeft = Math.Abs(DateDiff(DateInterval.Minute, CDate(Month(Now) & "/" & DateAndTime.Day(Now) & "/" & Year(Now) & " " & timeToStart), Now))
                     Dim dVar As Double = CDbl(timeLeft) / 60
                     Dim shourVar As String = dVar.ToString
                     If CDec(shourVar) >= 1 Then
@@ -929,7 +929,7 @@ Public Class Form1
 
         Label1.Text = "Update Will Begin in "
         Dim timeLeft As String = ""
-        timeLeft = Math.Abs(DateDiff(DateInterval.Minute, CDate(Month(Now) & "/" & Day(Now) & "/" & Year(Now) & " " & timeToStart), Now))
+        timeLeft = Math.Abs(DateDiff(DateInterval.Minute, CDate(Month(Now) & "/" & DateAndTime.Day(Now) & "/" & Year(Now) & " " & timeToStart), Now))
         Dim dVar As Double = CDbl(timeLeft) / 60
         Dim shourVar As String = dVar.ToString
         If CDec(shourVar) >= 1 Then
