@@ -1,8 +1,11 @@
 #!/usr/bin/env bash
-# Builds ValvaTra and starts it under Mono as on a customer's machine; arguments go to the program.
+# Builds ValvaTra, brings up its databases, FTP stand-in and layout (setup.sh), and starts it
+# under Mono as on a customer's machine, from /C/Rentazo; arguments go to the program.
 set -e
-if [ -z "$DISPLAY" ]; then exec xvfb-run -a -s "-screen 0 1280x1024x24" bash "$0" "$@"; fi
+if [ -z "$DISPLAY" ]; then exec xvfb-run -a bash "$0" "$@"; fi
 cd "$(dirname "$0")"
 dotnet build src -nologo -v q
+bash setup.sh
+cp -r src/bin/Debug/net48/. /C/Rentazo/
 cd /
-MONO_IOMAP=all exec mono "$OLDPWD/src/bin/Debug/net48/ValvaTra.exe" "$@"
+PATH="$OLDPWD/stubs:$PATH" MONO_IOMAP=all exec mono /C/Rentazo/ValvaTra.exe "$@"

@@ -30,6 +30,7 @@ Public Class Form1
     Public passwrd As String = "<CODES_DB_PASSWORD>"
     Public PVar As String
     Public Rentazo_Web_IP As String = "www.contoso-health.example"
+    Public Rentazo_FTP_IP As String = "ftp.contoso-health.example"
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim args As String() = System.Environment.GetCommandLineArgs()
@@ -53,7 +54,7 @@ Public Class Form1
                         outputFile.WriteLine("Thank you," & vbCrLf)
                         outputFile.WriteLine("- Contoso Health Systems")
                         outputFile.Close()
-                        Process.Start(fileBackup)
+                        Process.Start("notepad", """" & fileBackup & """")
 
                         Dim backupProcess As New Process()
                         backupProcess.StartInfo.FileName = databaseBackup
@@ -121,7 +122,12 @@ Public Class Form1
     End Sub
 
     Private Sub getSqlIP()
-
+        Try
+            Dim lines As String() = File.ReadAllLines("C:\Rentazo\sqlip.txt")
+            Rentazo_Web_IP = lines(0)
+            Rentazo_FTP_IP = lines(1)
+        Catch
+        End Try
     End Sub
 
     Sub CopyAll(ByVal source As DirectoryInfo, ByVal target As DirectoryInfo)
@@ -489,7 +495,7 @@ Public Class Form1
                
                 System.Threading.Thread.Sleep(1000)
                 Dim ftp As EnterpriseDT.Net.Ftp.FTPConnection = New EnterpriseDT.Net.Ftp.FTPConnection()
-                ftp.ServerAddress = "ftp.contoso-health.example"
+                ftp.ServerAddress = Rentazo_FTP_IP
                 ftp.UserName = "ftpupdater" '<-- your username
                 ftp.Password = "<FTP_PASSWORD>" '<-- your password
                 ftp.Timeout = 1800000
@@ -690,7 +696,7 @@ Public Class Form1
             outputFile.WriteLine("Thank you," & vbCrLf)
             outputFile.WriteLine("- Contoso Health Systems")
             outputFile.Close()
-            Process.Start(outputFileName)
+            Process.Start("notepad", """" & outputFileName & """")
 
             Dim myConnection As MySqlConnection = New MySqlConnection(MasterControlstr)
             Dim exitCommand As New MySqlCommand
@@ -730,7 +736,7 @@ Public Class Form1
              
                 System.Threading.Thread.Sleep(1000)
                 Dim ftp As EnterpriseDT.Net.Ftp.FTPConnection = New EnterpriseDT.Net.Ftp.FTPConnection()
-                ftp.ServerAddress = "ftp.contoso-health.example"
+                ftp.ServerAddress = Rentazo_FTP_IP
                 ftp.UserName = "ftp.contoso-health.example|ftpupdater" '<-- your username
                 ftp.Password = "<FTP_PASSWORD>" '<-- your password
                 ftp.Timeout = 1800000
@@ -896,7 +902,7 @@ Public Class Form1
             outputFile.WriteLine("Thank you," & vbCrLf)
             outputFile.WriteLine("- Contoso Health Systems")
             outputFile.Close()
-            Process.Start(outputFileName)
+            Process.Start("notepad", """" & outputFileName & """")
 
             Dim myConnection As MySqlConnection = New MySqlConnection(MasterControlstr)
             Dim exitCommand As New MySqlCommand

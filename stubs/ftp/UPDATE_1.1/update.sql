@@ -1,0 +1,1 @@
+UPDATE facility SET currentVersion = '1.1';
