@@ -549,11 +549,6 @@ Public Class Form1
 
                 ProgressBar1.Value = ProgressBar1.Value + 1
                 Me.Show()
-                If versionNum.ToUpper.Contains("EXE") Then
-
-                Else
-                    currentVersion = versionNum
-                End If
                 count = count + 1
             Next
         Catch ex As Exception
@@ -578,6 +573,7 @@ Public Class Form1
         statGrid.Refresh()
         requiredVersions = getRequiredVersions()
         Try
+            updateVersionsTable(query, New MySqlParameter("@dateStarted", dateStarted), New MySqlParameter("@timeStarted", timeStarted), New MySqlParameter("@facilityName", corporateName))
             Dim count As Integer = 1
             For Each versionNum As String In requiredVersions
 

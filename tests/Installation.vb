@@ -24,7 +24,7 @@ Public Module Installation
     ' Installed 2.0 with an old Rentazo.exe and a KSTIMER row; 2.1 and 2.2 pending, their packages on the FTP stand-in.
     Public Sub InstallVersion20()
         Run("bash", Root & "/setup.sh").WaitForExit()
-        Run("bash", "-c ""rm -rf /C/Rentazo/UPDATEs/* /C/Rentazo/Images/* /C/RentaZo_*.TXT /C/Rentazo/QuaviVia.exe /C/Rentazo/*.sql " & FtpFolder & "*2.*""").WaitForExit()
+        Run("bash", "-c ""pkill -f [V]alvaTra.exe; pkill xmessage; rm -rf /C/Rentazo/UPDATEs/* /C/Rentazo/Images/* /C/RentaZo_*.TXT /C/Rentazo/*.sql " & FtpFolder & "*2.*""").WaitForExit()
         File.WriteAllText("/C/Rentazo/Rentazo.exe", "build 2.0")
         Sql(Master, "DELETE FROM facility; INSERT INTO facility VALUES ('2.0'); DELETE FROM programline; INSERT INTO programline VALUES ('KSTIMER', '10')")
         Sql(Codes, "DELETE FROM versionStats; DELETE FROM versions; INSERT INTO versions VALUES ('2.0'), ('2.1'), ('2.2')")
