@@ -1,6 +1,3 @@
-Imports System.IO
-Imports MySql.Data.MySqlClient
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' The installation on this machine as setup.sh lays it out, and the program started as README starts it.

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ' Jobs 1 to 3: the program installs every pending version, at once or at a time given, and exits.
 Public Class UpdateTests
 
