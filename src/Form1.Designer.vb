@@ -102,8 +102,8 @@ Partial Class Form1
         Me.ControlBox = False
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.ProgressBar1)
-        Me.Controls.Add(Me.statGrid)
         Me.Controls.Add(Me.updateButton)
+        Me.Controls.Add(Me.statGrid)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Name = "Form1"
         Me.Text = "ValvaTra"

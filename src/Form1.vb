@@ -65,8 +65,10 @@ Public Class Form1
                         backupProcess.Close()
 
 
-                    Catch
-
+                    Catch ex As Exception
+                        MsgBox(ex.ToString)
+                        Me.Close()
+                        Exit Sub
                     End Try
                 End If
 
@@ -206,6 +208,7 @@ Public Class Form1
             End Using
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Throw
         End Try
 
 
@@ -327,7 +330,7 @@ Public Class Form1
             If TmpDate.Length = 10 Then ' MM/DD/YYYY Format
                 If type = "S" Then
 
-                    RetSql = TmpDate.Substring(6, 4) & "-" & TmpDate.Substring(0, 5)
+                    RetSql = TmpDate.Substring(6, 4) & "-" & TmpDate.Substring(0, 2) & "-" & TmpDate.Substring(3, 2)
                 End If
             End If
 
@@ -354,14 +357,14 @@ Public Class Form1
                 strFileLine = myFile.ReadLine
                 index = index + 1
                 sparray(index) = strFileLine
-            Loop While Not (strFileLine Is Nothing)
+            Loop While Not (strFileLine Is Nothing) And index < 10
 
             myFile.Close()
 
             MSDatabase = sparray(1) 'RECIVING DATABASE NAME
             MSServer = sparray(2)
             MSUserID = sparray(3)
-            MSPassword = "<MASTER_DB_PASSWORD>"
+            MSPassword = sparray(4)
             myConDatabase = sparray(5)
             ImagePath = sparray(6)
             Try
@@ -375,6 +378,7 @@ Public Class Form1
             MasterControlstr = "database=Master;server=" & MSServer & ";user ID=" & MSUserID & ";password=" & MSPassword & ";pooling=true"
 
         Catch ex As Exception
+            myFile.Close()
             MsgBox(ex.ToString)
         End Try
 
@@ -458,6 +462,7 @@ Public Class Form1
             Me.Show()
 
         Catch ex As Exception
+            myControlConnection.Close()
             MsgBox(ex.ToString)
         End Try
         If versionList.Count > 0 Then

@@ -26,7 +26,7 @@ Public Class HelperTests
     Public Sub RetDateWithATypeGivesEachForm()
         Assert.Equal("Sat, Dec 05 2026", form.RetDate("12/05/2026", "L"))
         Assert.Equal("20261205", form.RetDate("2026-12-05", "M"))
-        Assert.Equal("2026-12/05", form.RetDate("12/05/2026", "S"))
+        Assert.Equal("2026-12-05", form.RetDate("12/05/2026", "S"))
         Assert.Equal(" ", form.RetDate("2026125", "M"))
     End Sub
 End Class

@@ -23,6 +23,7 @@ Public Module Installation
         Run("bash", Root & "/setup.sh").WaitForExit()
         Run("bash", "-c ""pkill -f [V]alvaTra.exe; pkill xmessage; rm -rf /C/Rentazo/UPDATEs/* /C/Rentazo/Images/* /C/RentaZo_*.TXT /C/Rentazo/*.sql " & FtpFolder & "*2.*""").WaitForExit()
         File.WriteAllText("/C/Rentazo/Rentazo.exe", "build 2.0")
+        File.Copy(Root & "/src/system.txt", "/C/Rentazo/system.txt", True)
         Sql(Master, "DELETE FROM facility; INSERT INTO facility VALUES ('2.0'); DELETE FROM programline; INSERT INTO programline VALUES ('KSTIMER', '10')")
         Sql(Codes, "DELETE FROM versionStats; DELETE FROM versions; INSERT INTO versions VALUES ('2.0'), ('2.1'), ('2.2')")
         Package("2.1", "2.1.sql", "INSERT INTO programline VALUES ('RUN', '2.1');")
@@ -44,8 +45,8 @@ Public Module Installation
         Return Run("bash", Root & "/start.sh " & argument)
     End Function
 
-    ' Waits for the window of this name (a dialog's button or title), then gives it the xdotool command.
+    ' Waits up to a minute for the window of this name (a dialog's button or title), then gives it the xdotool command.
     Public Sub Answer(ByVal window As String, ByVal command As String)
-        Run("bash", "-c ""id=$(xdotool search --sync --name '^" & window & "$' | head -1); xdotool " & command & """").WaitForExit()
+        Run("bash", "-c ""id=$(timeout 60 xdotool search --sync --onlyvisible --name '^" & window & "$' | head -1); xdotool " & command & """").WaitForExit()
     End Sub
 End Module

@@ -4,6 +4,8 @@ Public Class UpdateTests
     <Fact>
     Public Sub ImmediateUpdateInstallsEveryPendingVersionAndExits()
         InstallVersion20()
+        Run("mariadb", "-e ""CREATE USER IF NOT EXISTS 'frontdesk'@'%' IDENTIFIED BY 'desk-pass'; GRANT ALL ON Master.* TO 'frontdesk'@'%'""").WaitForExit()
+        File.WriteAllLines("/C/Rentazo/system.txt", {"Master", "127.0.0.1", "frontdesk", "desk-pass", "Master", "C:\Rentazo\Images", "Sample Facility"})
         Dim program As Process = Start()
         Assert.True(program.WaitForExit(180000))
         Assert.Equal("2.1,2.2", Sql(Master, "SELECT crystalname FROM programline WHERE program = 'RUN'"))
@@ -16,7 +18,14 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
-    Public Sub PackageMissingOnTheServerRecordsTheErrorAndCloses()
+    Public Sub UpdateButtonIsInFrontOfTheGrid()
+        Dim form As New Form1()
+        Dim button As Control = form.Controls("updateButton")
+        Assert.Same(button, form.GetChildAtPoint(button.Location))
+    End Sub
+
+    <Fact>
+    Public Sub PackageMissingOrCorruptRecordsTheErrorAndCloses()
         InstallVersion20()
         File.Delete(FtpFolder & "UPDATE_2.1.ZIP")
         Dim program As Process = Start()
@@ -24,6 +33,16 @@ Public Class UpdateTests
         Assert.True(program.WaitForExit(60000))
         Assert.Contains("UPDATE_2.1.ZIP", Sql(Codes, "SELECT note FROM versionStats").ToString)
         Assert.Equal("build 2.0", File.ReadAllText("/C/Rentazo/Rentazo.exe"))
+
+        InstallVersion20()
+        File.WriteAllText(FtpFolder & "UPDATE_2.1.ZIP", "not a zip")
+        program = Start()
+        Answer("OK", "key Return")
+        Threading.Thread.Sleep(2000)
+        Answer("OK", "key Return")
+        Assert.True(program.WaitForExit(60000))
+        Assert.Contains("extractFile", Sql(Codes, "SELECT note FROM versionStats").ToString)
+        Assert.Equal("2.0", Sql(Master, "SELECT currentVersion FROM facility"))
     End Sub
 
     <Fact>
@@ -43,6 +62,18 @@ Public Class UpdateTests
         Assert.Equal(0L, Sql(Master, "SELECT COUNT(*) FROM programline WHERE program = 'KSTIMER'"))
         Assert.Equal("build 2.2", File.ReadAllText("/C/Rentazo/Rentazo.exe"))
         Assert.Equal("Version 2.2", Sql(Codes, "SELECT note FROM versionStats WHERE timeFinished IS NOT NULL"))
+    End Sub
+
+    <Fact>
+    Public Sub BackupThatFailsStopsTheScheduledUpdate()
+        InstallVersion20()
+        Directory.CreateDirectory("/C/RentaZo_DB_Backup.TXT")
+        Dim program As Process = Start("schedule")
+        Answer("Yes", "mousemove --window $id 5 5 click 1")
+        Answer("OK", "key Return")
+        Assert.True(program.WaitForExit(60000))
+        Assert.Equal(0L, Sql(Codes, "SELECT COUNT(*) FROM versionStats"))
+        Assert.Equal("2.0", Sql(Master, "SELECT currentVersion FROM facility"))
     End Sub
 
     <Fact>
