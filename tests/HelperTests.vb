@@ -1,4 +1,4 @@
-' Job 4: the public helpers on Form1.
+' The public helpers on Form1.
 Public Class HelperTests
     Private ReadOnly form As New Form1()
 

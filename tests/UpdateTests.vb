@@ -1,4 +1,4 @@
-' Jobs 1 to 3: the program installs every pending version, at once or at a time given, and exits.
+' The program installs every pending version, at once or at a time given, and exits.
 Public Class UpdateTests
 
     <Fact>
