@@ -1,7 +1,5 @@
 Imports MySql.Data.MySqlClient
 Imports System.IO
-Imports System.Text
-Imports System.Windows.Forms.DataGridView
 
 Public Class Form1
 
@@ -347,7 +345,6 @@ Public Class Form1
 
         Dim sparray(10) As String
         Dim index As Integer
-        Dim pos As Integer
         Dim strFileLine As String
 
         Try
@@ -435,11 +432,6 @@ Public Class Form1
         myControlCommand.CommandText = "SELECT * FROM versions WHERE versionNumber > @currentVersion  order by versionNumber"
         myControlCommand.Parameters.AddWithValue("@currentVersion", currentVersion)
 
-        Dim args As String() = System.Environment.GetCommandLineArgs()
-        If args.Length > 1 Then
-            myControlCommand.CommandText = "SELECT * FROM versions WHERE versionNumber > @currentVersion  order by versionNumber"
-        End If
-
         Try
             myControlConnection.Open()
             myReader = myControlCommand.ExecuteReader()
@@ -468,7 +460,7 @@ Public Class Form1
         If versionList.Count > 0 Then
             versionList.Add("VERSION" & versionList(versionList.Count - 1).ToString & "_EXE")
         Else
-            versionList.Add("VERSION" & currentVersion.ToString & "_EXE")
+            versionList.Add("VERSION" & currentVersion & "_EXE")
             ProgressBar1.Maximum = (7 * versionList.Count)
 
 
@@ -485,7 +477,7 @@ Public Class Form1
 
 
     Private Sub startTimedUpdate()
-        Dim requiredVersions As New ArrayList
+        Dim requiredVersions As ArrayList
         Dim dateStarted As String = Format(DateAndTime.Now, "yyyy-MM-dd")
         Dim timeStarted As String = Format(DateAndTime.Now, "hh:mm:ss")
         Dim query As String = "INSERT IGNORE INTO versionStats (dateStarted, timeStarted, facilityName, note) VALUES (@dateStarted, @timeStarted, @facilityName, '')"
@@ -547,7 +539,7 @@ Public Class Form1
 
                 Dim currentFilePath As String = Application.StartupPath & "\UPDATEs\UPDATE_" & versionNum & ".ZIP"
                 Dim tmpPath As String = Application.StartupPath & "\UPDATEs\" & versionNum & "\"
-                Dim tmpCreation As DirectoryInfo = Directory.CreateDirectory(tmpPath)
+                Directory.CreateDirectory(tmpPath)
 
                 extractFile(currentFilePath, tmpPath)
 
@@ -570,7 +562,7 @@ Public Class Form1
     End Sub
 
     Private Sub finishTimedUpdate()
-        Dim requiredVersions As New ArrayList
+        Dim requiredVersions As ArrayList
         Dim dateStarted As String = Format(DateAndTime.Now, "yyyy-MM-dd")
         Dim timeStarted As String = Format(DateAndTime.Now, "hh:mm:ss")
         Dim query As String = "INSERT IGNORE INTO versionStats (dateStarted, timeStarted, facilityName, note) VALUES (@dateStarted, @timeStarted, @facilityName, '')"
@@ -588,7 +580,7 @@ Public Class Form1
                 If renameBuild() Then
                     Dim currentFilePath As String = Application.StartupPath & "\UPDATEs\UPDATE_" & versionNum & ".ZIP"
                     Dim tmpPath As String = Application.StartupPath & "\UPDATEs\" & versionNum & "\"
-                    Dim tmpCreation As DirectoryInfo = Directory.CreateDirectory(tmpPath)
+                    Directory.CreateDirectory(tmpPath)
                     extractFile(currentFilePath, tmpPath)
                     ProgressBar1.Value = ProgressBar1.Value + 1
                     Me.Show()
@@ -722,7 +714,7 @@ Public Class Form1
 
     Private Sub updateButton_Click(sender As Object, e As EventArgs) Handles updateButton.Click
 
-        Dim requiredVersions As New ArrayList
+        Dim requiredVersions As ArrayList
         Dim dateStarted As String = Format(DateAndTime.Now, "yyyy-MM-dd")
         Dim timeStarted As String = Format(DateAndTime.Now, "hh:mm:ss")
         Dim query As String = "INSERT IGNORE INTO versionStats (dateStarted, timeStarted, facilityName, note) VALUES (@dateStarted, @timeStarted, @facilityName, '')"
@@ -785,7 +777,7 @@ Public Class Form1
                 If renameBuild() Then
                     Dim currentFilePath As String = Application.StartupPath & "\UPDATEs\UPDATE_" & versionNum & ".ZIP"
                     Dim tmpPath As String = Application.StartupPath & "\UPDATEs\" & versionNum & "\"
-                    Dim tmpCreation As DirectoryInfo = Directory.CreateDirectory(tmpPath)
+                    Directory.CreateDirectory(tmpPath)
                     extractFile(currentFilePath, tmpPath)
                     ProgressBar1.Value = ProgressBar1.Value + 1
                     Me.Show()
@@ -839,7 +831,7 @@ Public Class Form1
                     renameBuild()
                     Dim currentFilePath As String = Application.StartupPath & "\UPDATEs\UPDATE_" & versionNum & ".ZIP"
                     Dim tmpPath As String = Application.StartupPath & "\UPDATEs\" & versionNum & "\"
-                    Dim tmpCreation As DirectoryInfo = Directory.CreateDirectory(tmpPath)
+                    Directory.CreateDirectory(tmpPath)
 
                     extractFile(currentFilePath, tmpPath)
                     ProgressBar1.Value = ProgressBar1.Value + 1
@@ -935,17 +927,15 @@ Public Class Form1
         End If
 
         Label1.Text = "Update Will Begin in "
-        Dim timeLeft As String = ""
-        timeLeft = Math.Abs(DateDiff(DateInterval.Minute, CDate(Month(Now) & "/" & DateAndTime.Day(Now) & "/" & Year(Now) & " " & timeToStart), Now))
-        Dim dVar As Double = CDbl(timeLeft) / 60
-        Dim shourVar As String = dVar.ToString
-        If CDec(shourVar) >= 1 Then
-            shourVar = Format(CInt(timeLeft) \ 60, "00")
+        Dim timeLeft As String = Math.Abs(DateDiff(DateInterval.Minute, CDate(Month(Now) & "/" & DateAndTime.Day(Now) & "/" & Year(Now) & " " & timeToStart), Now))
+        Dim hoursLeft As String
+        If CDbl(timeLeft) / 60 >= 1 Then
+            hoursLeft = Format(CInt(timeLeft) \ 60, "00")
         Else
-            shourVar = "00"
+            hoursLeft = "00"
         End If
         timeLeft = Format(CInt(timeLeft Mod 60), "00")
-        Label1.Text = Label1.Text & shourVar & ":" & timeLeft
+        Label1.Text = Label1.Text & hoursLeft & ":" & timeLeft
         If Format(CDate(timeToStart), "HH:mm") <= Format(DateAndTime.Now, "HH:mm") Then
             Label1.Text = "Update Progress:"
             If initialFinished = True Then
