@@ -90,17 +90,15 @@ Public Class Form1
                     startTimedUpdate()
 
                     Label1.Text = "Update Will Begin in "
-                    Dim timeLeft As String = ""
-                    timeLeft = Math.Abs(DateDiff(DateInterval.Minute, CDate(Month(Now) & "/" & DateAndTime.Day(Now) & "/" & Year(Now) & " " & timeToStart), Now))
-                    Dim dVar As Double = CDbl(timeLeft) / 60
-                    Dim shourVar As String = dVar.ToString
-                    If CDec(shourVar) >= 1 Then
-                        shourVar = Format(CInt(timeLeft) \ 60, "00")
+                    Dim timeLeft As String = Math.Abs(DateDiff(DateInterval.Minute, CDate(Month(Now) & "/" & DateAndTime.Day(Now) & "/" & Year(Now) & " " & timeToStart), Now))
+                    Dim hoursLeft As String
+                    If CDbl(timeLeft) / 60 >= 1 Then
+                        hoursLeft = Format(CInt(timeLeft) \ 60, "00")
                     Else
-                        shourVar = "00"
+                        hoursLeft = "00"
                     End If
                     timeLeft = Format(CInt(timeLeft Mod 60), "00")
-                    Label1.Text = Label1.Text & shourVar & ":" & timeLeft
+                    Label1.Text = Label1.Text & hoursLeft & ":" & timeLeft
                     Timer1.Enabled = True
 
 
